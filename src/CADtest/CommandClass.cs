@@ -207,9 +207,9 @@ namespace CADtest
             Database db = doc.Database;//获取当前文档的数据库
             //开启事务
             Transaction trans = db.TransactionManager.StartTransaction();
-            // A null result from GetNewString ends the command before any selection.
+            // GetNewString returns "" on a cancel, which ends the command before any selection.
             string newNum = UserInput.GetNewString(doc, "图号");
-            if (newNum == null)
+            if (newNum == "")
             {
                 return;
             }
