@@ -71,35 +71,25 @@ Namespace FarPoint.Win.Spread
         Public Property VisualStyles As FarPoint.Win.VisualStyles
     End Class
 
-    Public Class Columns
-        Private ReadOnly items As New List(Of Column)
-        Public ReadOnly Property [Default] As New Column
-        Public Function [Get](index As Integer) As Column
-            While items.Count <= index
-                items.Add(New Column)
+    ''' <summary>A sheet's columns or rows: the default one, and each made when first asked for.</summary>
+    Public Class Items(Of T As New)
+        Private ReadOnly list As New List(Of T)
+        Public ReadOnly Property [Default] As New T
+        Public Function [Get](index As Integer) As T
+            While list.Count <= index
+                list.Add(New T)
             End While
-            Return items(index)
-        End Function
-    End Class
-
-    Public Class Rows
-        Private ReadOnly items As New List(Of Row)
-        Public ReadOnly Property [Default] As New Row
-        Public Function [Get](index As Integer) As Row
-            While items.Count <= index
-                items.Add(New Row)
-            End While
-            Return items(index)
+            Return list(index)
         End Function
     End Class
 
     ''' <summary>A header, footer or filter bar of a sheet.</summary>
     Public Class SheetPart
-        Public Sub New(columns As Columns)
+        Public Sub New(columns As Items(Of Column))
             Me.Columns = columns
         End Sub
-        Public ReadOnly Property Columns As Columns
-        Public ReadOnly Property Rows As New Rows
+        Public ReadOnly Property Columns As Items(Of Column)
+        Public ReadOnly Property Rows As New Items(Of Row)
         Public ReadOnly Property DefaultStyle As New StyleInfo
         Public Property ColumnCount As Integer
     End Class
@@ -132,11 +122,11 @@ Namespace FarPoint.Win.Spread
         Public Property SelectionUnit As FarPoint.Win.Spread.Model.SelectionUnit
         Public Property ActiveRowIndex As Integer = -1
         Public Property ActiveColumnIndex As Integer = -1
-        Public ReadOnly Property Columns As New Columns
+        Public ReadOnly Property Columns As New Items(Of Column)
         Public ReadOnly Property ColumnHeader As SheetPart
-        Public ReadOnly Property RowHeader As New SheetPart(New Columns)
-        Public ReadOnly Property ColumnFooter As New SheetPart(New Columns)
-        Public ReadOnly Property FilterBar As New SheetPart(New Columns)
+        Public ReadOnly Property RowHeader As New SheetPart(New Items(Of Column))
+        Public ReadOnly Property ColumnFooter As New SheetPart(New Items(Of Column))
+        Public ReadOnly Property FilterBar As New SheetPart(New Items(Of Column))
         Public ReadOnly Property DefaultStyle As New StyleInfo
         Public ReadOnly Property ColumnFooterSheetCornerStyle As New StyleInfo
         Public ReadOnly Property FilterBarHeaderStyle As New StyleInfo
