@@ -57,7 +57,6 @@ namespace Autodesk.AutoCAD.Geometry
     {
         private readonly double[] m;
         internal Matrix3d(double[] values) { m = values; }
-        internal static Matrix3d Identity => new Matrix3d(new double[] { 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 });
 
         public static Matrix3d Displacement(Vector3d v) =>
             new Matrix3d(new double[] { 1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1 });
