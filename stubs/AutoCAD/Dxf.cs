@@ -24,17 +24,24 @@ namespace Autodesk.AutoCAD.Host
             public int I => int.Parse(Value, Inv);
         }
 
+        /// <summary>A record: its type (the 0 group) and the groups up to the next 0 group.</summary>
+        private class Entry : List<Group>
+        {
+            public string Get(int code, string def = null) => Find(g => g.Code == code)?.Value ?? def;
+            public double D(int code, string def = "0") => double.Parse(Get(code, def), Inv);
+            public int I(int code, string def = "0") => int.Parse(Get(code, def), Inv);
+        }
+
         public static Database Read(string path)
         {
             string[] lines = File.ReadAllLines(path, Encoding.UTF8);
             var groups = new List<Group>();
             for (int i = 0; i + 1 < lines.Length; i += 2)
                 groups.Add(new Group { Code = int.Parse(lines[i].Trim(), Inv), Value = lines[i + 1].Trim() });
-            // Each record: its type (the 0 group) and the groups up to the next 0 group.
-            var records = new List<List<Group>>();
+            var records = new List<Entry>();
             foreach (Group g in groups)
             {
-                if (g.Code == 0) records.Add(new List<Group>());
+                if (g.Code == 0) records.Add(new Entry());
                 if (records.Count > 0) records[records.Count - 1].Add(g);
             }
 
@@ -43,11 +50,10 @@ namespace Autodesk.AutoCAD.Host
             string section = null, clayer = null;
             BlockTableRecord block = null;
             BlockReference insert = null;
-            foreach (List<Group> r in records)
+            foreach (Entry r in records)
             {
                 string type = r[0].Value;
-                string Get(int code, string def = null) => r.FirstOrDefault(g => g.Code == code)?.Value ?? def;
-                if (type == "SECTION") { section = Get(2); continue; }
+                if (type == "SECTION") { section = r.Get(2); continue; }
                 if (type == "ENDSEC") { section = null; continue; }
                 if (section == "HEADER")
                 {
@@ -56,43 +62,43 @@ namespace Autodesk.AutoCAD.Host
                 }
                 else if (section == "TABLES" && type == "LAYER")
                 {
-                    var layer = (LayerTableRecord)Record(db, db.Layers, Get(2), Get(5), () => new LayerTableRecord());
-                    layer.Color = Color.FromColorIndex(ColorMethod.ByAci, short.Parse(Get(62, "7"), Inv));
-                    layer.IsFrozen = (int.Parse(Get(70, "0"), Inv) & 1) != 0;
+                    var layer = (LayerTableRecord)Record(db, db.Layers, r.Get(2), r.Get(5), () => new LayerTableRecord());
+                    layer.Color = Color.FromColorIndex(ColorMethod.ByAci, (short)r.I(62, "7"));
+                    layer.IsFrozen = (r.I(70) & 1) != 0;
                 }
                 else if (section == "TABLES" && type == "STYLE")
                 {
-                    var style = (TextStyleTableRecord)Record(db, db.Styles, Get(2), Get(5), () => new TextStyleTableRecord());
-                    style.FileName = Get(3, "");
-                    style.BigFontFileName = Get(4, "");
+                    var style = (TextStyleTableRecord)Record(db, db.Styles, r.Get(2), r.Get(5), () => new TextStyleTableRecord());
+                    style.FileName = r.Get(3, "");
+                    style.BigFontFileName = r.Get(4, "");
                 }
                 else if (section == "BLOCKS" && type == "BLOCK")
                 {
-                    block = (BlockTableRecord)Record(db, db.Blocks, Get(2), null, () => new BlockTableRecord());
+                    block = (BlockTableRecord)Record(db, db.Blocks, r.Get(2), null, () => new BlockTableRecord());
                     block.Origin = Point(r, 10);
                 }
                 else if (section == "BLOCKS" && type == "ENDBLK") block = null;
                 else if (type == "SEQEND") insert = null;
                 else if (type == "ATTRIB" && insert != null)
                 {
-                    var a = new AttributeReference { Tag = Get(2, "") };
+                    var a = new AttributeReference { Tag = r.Get(2, "") };
                     Text(db, r, a);
-                    a.VerticalMode = (TextVerticalMode)int.Parse(Get(74, "0"), Inv);
-                    a.LayerId = LayerId(db, Get(8, "0"));
-                    a.ColorIndex = int.Parse(Get(62, "256"), Inv);
+                    a.VerticalMode = (TextVerticalMode)r.I(74);
+                    a.LayerId = LayerId(db, r.Get(8, "0"));
+                    a.ColorIndex = r.I(62, "256");
                     insert.AttributeCollection.Items.Add(a);
                     a.Owner = insert;
-                    insert.AddAttribute(a, Get(5));
+                    insert.AddAttribute(a, r.Get(5));
                 }
                 else if (section == "BLOCKS" && block != null || section == "ENTITIES")
                 {
                     Entity e = Entity(db, r, refs);
                     if (e == null) continue;
-                    e.LayerId = LayerId(db, Get(8, "0"));
-                    e.ColorIndex = int.Parse(Get(62, "256"), Inv);
-                    BlockTableRecord owner = block ?? (Get(67) == "1" ? db.PaperSpace : db.ModelSpace);
-                    owner.AppendEntity(e, Get(5));
-                    insert = e is BlockReference && Get(66) == "1" ? (BlockReference)e : null;
+                    e.LayerId = LayerId(db, r.Get(8, "0"));
+                    e.ColorIndex = r.I(62, "256");
+                    BlockTableRecord owner = block ?? (r.Get(67) == "1" ? db.PaperSpace : db.ModelSpace);
+                    owner.AppendEntity(e, r.Get(5));
+                    insert = e is BlockReference && r.Get(66) == "1" ? (BlockReference)e : null;
                 }
             }
             foreach (Action resolve in refs) resolve();
@@ -117,71 +123,64 @@ namespace Autodesk.AutoCAD.Host
         private static ObjectId LayerId(Database db, string name) =>
             db.Layers.Has(name) ? db.Layers[name] : db.Layers.Add(new LayerTableRecord { Name = name });
 
-        private static Point3d Point(List<Group> r, int x)
-        {
-            double V(int code) => r.FirstOrDefault(g => g.Code == code)?.D ?? 0;
-            return new Point3d(V(x), V(x + 10), V(x + 20));
-        }
+        private static Point3d Point(Entry r, int x) => new Point3d(r.D(x), r.D(x + 10), r.D(x + 20));
 
-        private static void Text(Database db, List<Group> r, DBText t)
+        private static ObjectId Style(Database db, string name) => db.Styles[db.Styles.Has(name) ? name : "Standard"];
+
+        private static void Text(Database db, Entry r, DBText t)
         {
-            string Get(int code, string def) => r.FirstOrDefault(g => g.Code == code)?.Value ?? def;
             t.Position = Point(r, 10);
-            t.Height = double.Parse(Get(40, "0"), Inv);
-            t.TextString = Get(1, "");
-            string style = Get(7, "Standard");
-            t.TextStyleId = db.Styles.Has(style) ? db.Styles[style] : db.Styles["Standard"];
-            t.HorizontalMode = (TextHorizontalMode)int.Parse(Get(72, "0"), Inv);
-            t.VerticalMode = (TextVerticalMode)int.Parse(Get(73, "0"), Inv);
+            t.Height = r.D(40);
+            t.TextString = r.Get(1, "");
+            t.TextStyleId = Style(db, r.Get(7, "Standard"));
+            t.HorizontalMode = (TextHorizontalMode)r.I(72);
+            t.VerticalMode = (TextVerticalMode)r.I(73);
             t.AlignmentPoint = r.Any(g => g.Code == 11) ? Point(r, 11) : t.Position;
         }
 
-        private static Entity Entity(Database db, List<Group> r, List<Action> refs)
+        private static Entity Entity(Database db, Entry r, List<Action> refs)
         {
-            string Get(int code, string def) => r.FirstOrDefault(g => g.Code == code)?.Value ?? def;
-            double D(int code) => double.Parse(Get(code, "0"), Inv);
             switch (r[0].Value)
             {
                 case "LWPOLYLINE":
-                    var pl = new Polyline { Closed = (int.Parse(Get(70, "0"), Inv) & 1) != 0 };
+                    var pl = new Polyline { Closed = (r.I(70) & 1) != 0 };
                     for (int i = 0; i < r.Count; i++)
                         if (r[i].Code == 10 && i + 1 < r.Count && r[i + 1].Code == 20)
                             pl.Vertices.Add(new Point2d(r[i].D, r[i + 1].D));
                     return pl;
                 case "CIRCLE":
-                    return new Circle(Point(r, 10), Vector3d.ZAxis, D(40));
+                    return new Circle(Point(r, 10), Vector3d.ZAxis, r.D(40));
                 case "TEXT":
                     var text = new DBText();
                     Text(db, r, text);
                     return text;
                 case "MTEXT":
-                    string style = Get(7, "Standard");
                     return new MText
                     {
-                        Location = Point(r, 10), TextHeight = D(40), Width = D(41),
-                        Attachment = (AttachmentPoint)int.Parse(Get(71, "1"), Inv),
-                        Contents = Get(1, "").Replace("\\P", "\n"),
-                        TextStyleId = db.Styles.Has(style) ? db.Styles[style] : db.Styles["Standard"]
+                        Location = Point(r, 10), TextHeight = r.D(40), Width = r.D(41),
+                        Attachment = (AttachmentPoint)r.I(71, "1"),
+                        Contents = r.Get(1, "").Replace("\\P", "\n"),
+                        TextStyleId = Style(db, r.Get(7, "Standard"))
                     };
                 case "INSERT":
-                    var br = new BlockReference(Point(r, 10), db.Blocks[Get(2, "")])
+                    var br = new BlockReference(Point(r, 10), db.Blocks[r.Get(2, "")])
                     {
-                        Rotation = D(50) * Math.PI / 180,
-                        ScaleX = double.Parse(Get(41, "1"), Inv), ScaleY = double.Parse(Get(42, "1"), Inv),
-                        ScaleZ = double.Parse(Get(43, "1"), Inv)
+                        Rotation = r.D(50) * Math.PI / 180,
+                        ScaleX = r.D(41, "1"), ScaleY = r.D(42, "1"),
+                        ScaleZ = r.D(43, "1")
                     };
                     return br;
                 case "HATCH":
                     return Hatch(r);
                 case "VIEWPORT":
-                    int flags = int.Parse(Get(90, "0"), Inv);
+                    int flags = r.I(90);
                     var vp = new Viewport
                     {
-                        CenterPoint = Point(r, 10), Width = D(40), Height = D(41),
-                        ViewCenter = new Point2d(D(12), D(22)), ViewHeight = D(45),
+                        CenterPoint = Point(r, 10), Width = r.D(40), Height = r.D(41),
+                        ViewCenter = new Point2d(r.D(12), r.D(22)), ViewHeight = r.D(45),
                         Locked = (flags & 0x4000) != 0, NonRectClipOn = (flags & 0x10000) != 0, On = (flags & 0x20000) == 0
                     };
-                    string clip = Get(340, null);
+                    string clip = r.Get(340);
                     var frozen = r.Where(g => g.Code == 341).Select(g => g.Value).ToList();
                     refs.Add(() =>
                     {
@@ -193,9 +192,9 @@ namespace Autodesk.AutoCAD.Host
             return null;
         }
 
-        private static Hatch Hatch(List<Group> r)
+        private static Hatch Hatch(Entry r)
         {
-            var hatch = new Hatch { PatternName = r.FirstOrDefault(g => g.Code == 2)?.Value ?? "SOLID" };
+            var hatch = new Hatch { PatternName = r.Get(2, "SOLID") };
             int at = r.FindIndex(g => g.Code == 91);
             if (at < 0) return hatch;
             int loops = r[at].I;
