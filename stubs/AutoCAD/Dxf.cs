@@ -53,7 +53,7 @@ namespace Autodesk.AutoCAD.Host
             foreach (Entry r in records)
             {
                 string type = r[0].Value;
-                if (type == "SECTION") { section = r.Get(2); continue; }
+                if (type == "SECTION") { section = r.Get(2); if (section != "HEADER") continue; }
                 if (type == "ENDSEC") { section = null; continue; }
                 if (section == "HEADER")
                 {
