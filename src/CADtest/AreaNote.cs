@@ -17,6 +17,7 @@ namespace CADtest
             Database db = doc.Database;//获取当前文档的数据库
             //使用编辑器请求用户选择对象
             PromptEntityResult per = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个对象"));
+            if (per.Status != PromptStatus.OK) return;
             
             using (Transaction trans = db.TransactionManager.StartTransaction())
             {

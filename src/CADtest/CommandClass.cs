@@ -51,8 +51,6 @@ namespace CADtest
         {
             Document doc = Application.DocumentManager.MdiActiveDocument;
             Database db = doc.Database;
-            // This transaction is neither committed nor disposed here, including on the early
-            // return when selection fails.
             Transaction trans = db.TransactionManager.StartTransaction();
             //打开块表，获取当前空间
             BlockTableRecord btr = trans.GetObject(HostApplicationServices.WorkingDatabase.CurrentSpaceId, OpenMode.ForWrite) as BlockTableRecord;
@@ -61,6 +59,7 @@ namespace CADtest
             PromptSelectionResult psr = doc.Editor.SelectAll();//选择对象
             if (psr.Status != PromptStatus.OK)
             {
+                trans.Dispose();
                 return;
             }
             // Prints how many entities were selected, as a check before the layer moves.
@@ -77,6 +76,8 @@ namespace CADtest
             LayerColorChange.LayerChange(psr, "DIM-空冷供水", "M-空调-设备");
             LayerColorChange.LayerChange(psr, "DUCT-加压送风管", "M-送风-风管");
             LayerColorChange.LayerChange(psr, "DUCT-加压送风管中心线", "M-送风-风管中线");
+            trans.Commit();
+            trans.Dispose();
             doc.Editor.UpdateScreen(); //刷新【ACAD函数】 redraw
             // Regen follows UpdateScreen so the moved entities redraw with their new layer
             // properties.
@@ -92,6 +93,7 @@ namespace CADtest
             Database db = doc.Database;//获取当前文档的数据库
             //使用编辑器请求用户选择对象
             PromptEntityResult per = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个对象"));
+            if (per.Status != PromptStatus.OK) return;
             //开启事务
             using (Transaction trans = db.TransactionManager.StartTransaction())
             {
@@ -130,6 +132,7 @@ namespace CADtest
             Database db = doc.Database;//获取当前文档的数据库
             //使用编辑器请求用户选择对象
             PromptEntityResult per = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个对象"));
+            if (per.Status != PromptStatus.OK) return;
             //开启事务
             using (Transaction trans = db.TransactionManager.StartTransaction())
             {
@@ -155,46 +158,50 @@ namespace CADtest
             Document doc = Application.DocumentManager.MdiActiveDocument;//获取当前活动文档
             Database db = doc.Database;//获取当前文档的数据库
             //开启事务
-            Transaction trans = db.TransactionManager.StartTransaction();
-            //获取用户选择对象
-            PromptEntityResult TitlePelm = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个文字对象"));
-            //获取用户选择的对象
-            Entity TitleText = trans.GetObject(TitlePelm.ObjectId, OpenMode.ForWrite) as Entity;
-            string title = null;
-            if (TitleText is DBText)
+            using (Transaction trans = db.TransactionManager.StartTransaction())
             {
-                DBText Text = TitleText as DBText;
-                title = Text.TextString;
-                // Spaces and the "1:100" scale suffix are stripped, so "一层 平面图 1:100" becomes
-                // "一层平面图".
-                title = title.Replace(" ", "");
-                title = title.Replace("1:100", "");
-                doc.Editor.WriteMessage("\n" + title);
-            }
-            // A non-text pick leaves title null and ends the command before the title block is
-            // requested.
-            if (title == null)
-            {
-                return;
-            }
-            //请求用户选择对象
-            PromptEntityResult tuqian = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个图签对象"));
-            Entity ent = trans.GetObject(tuqian.ObjectId, OpenMode.ForWrite) as Entity;
-            if (ent is BlockReference)
-            {
-                BlockReference br = ent as BlockReference;
-                foreach (ObjectId att in br.AttributeCollection)
+                //获取用户选择对象
+                PromptEntityResult TitlePelm = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个文字对象"));
+                if (TitlePelm.Status != PromptStatus.OK) return;
+                //获取用户选择的对象
+                Entity TitleText = trans.GetObject(TitlePelm.ObjectId, OpenMode.ForWrite) as Entity;
+                string title = null;
+                if (TitleText is DBText)
                 {
-                    AttributeReference object2 = att.GetObject(OpenMode.ForWrite) as AttributeReference;
-                    // Tag match is exact and case-sensitive; every attribute with this tag is
-                    // overwritten.
-                    if (object2.Tag == "图纸名称")
+                    DBText Text = TitleText as DBText;
+                    title = Text.TextString;
+                    // Spaces and the "1:100" scale suffix are stripped, so "一层 平面图 1:100" becomes
+                    // "一层平面图".
+                    title = title.Replace(" ", "");
+                    title = title.Replace("1:100", "");
+                    doc.Editor.WriteMessage("\n" + title);
+                }
+                // A non-text pick leaves title null and ends the command before the title block is
+                // requested.
+                if (title == null)
+                {
+                    return;
+                }
+                //请求用户选择对象
+                PromptEntityResult tuqian = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个图签对象"));
+                if (tuqian.Status != PromptStatus.OK) return;
+                Entity ent = trans.GetObject(tuqian.ObjectId, OpenMode.ForWrite) as Entity;
+                if (ent is BlockReference)
+                {
+                    BlockReference br = ent as BlockReference;
+                    foreach (ObjectId att in br.AttributeCollection)
                     {
-                        object2.TextString = title;
+                        AttributeReference object2 = att.GetObject(OpenMode.ForWrite) as AttributeReference;
+                        // Tag match is exact and case-sensitive; every attribute with this tag is
+                        // overwritten.
+                        if (object2.Tag == "图纸名称")
+                        {
+                            object2.TextString = title;
+                        }
                     }
                 }
+                trans.Commit();
             }
-            trans.Commit();
             doc.Editor.UpdateScreen(); //刷新【ACAD函数】 redraw
         }
         /// <summary>
@@ -206,30 +213,33 @@ namespace CADtest
             Document doc = Application.DocumentManager.MdiActiveDocument;//获取当前活动文档
             Database db = doc.Database;//获取当前文档的数据库
             //开启事务
-            Transaction trans = db.TransactionManager.StartTransaction();
-            // GetNewString returns "" on a cancel, which ends the command before any selection.
-            string newNum = UserInput.GetNewString(doc, "图号");
-            if (newNum == "")
+            using (Transaction trans = db.TransactionManager.StartTransaction())
             {
-                return;
-            }
-            //请求用户选择对象
-            PromptEntityResult tuqian = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个图签对象"));
-            Entity ent = trans.GetObject(tuqian.ObjectId, OpenMode.ForWrite) as Entity;
-            if (ent is BlockReference)
-            {
-                BlockReference br = ent as BlockReference;
-                foreach (ObjectId att in br.AttributeCollection)
+                // GetNewString returns "" on a cancel, which ends the command before any selection.
+                string newNum = UserInput.GetNewString(doc, "图号");
+                if (newNum == "")
                 {
-                    AttributeReference object2 = att.GetObject(OpenMode.ForWrite) as AttributeReference;
-                    // Only attributes tagged exactly "图号" receive the new number.
-                    if (object2.Tag == "图号")
+                    return;
+                }
+                //请求用户选择对象
+                PromptEntityResult tuqian = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个图签对象"));
+                if (tuqian.Status != PromptStatus.OK) return;
+                Entity ent = trans.GetObject(tuqian.ObjectId, OpenMode.ForWrite) as Entity;
+                if (ent is BlockReference)
+                {
+                    BlockReference br = ent as BlockReference;
+                    foreach (ObjectId att in br.AttributeCollection)
                     {
-                        object2.TextString = newNum;
+                        AttributeReference object2 = att.GetObject(OpenMode.ForWrite) as AttributeReference;
+                        // Only attributes tagged exactly "图号" receive the new number.
+                        if (object2.Tag == "图号")
+                        {
+                            object2.TextString = newNum;
+                        }
                     }
                 }
+                trans.Commit();
             }
-            trans.Commit();
             doc.Editor.UpdateScreen(); //刷新【ACAD函数】 redraw
         }
         /// <summary>

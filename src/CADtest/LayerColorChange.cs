@@ -91,8 +91,8 @@ namespace CADtest
 
 
             }
-            // This transaction is committed but never disposed.
             trans.Commit();
+            trans.Dispose();
         }
 
         /// <summary>

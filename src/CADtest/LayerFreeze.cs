@@ -108,10 +108,11 @@ namespace CADtest
             // "1" gives water layers, "2" air layers; any other input except "3" still adds the
             // annotation layers below.
             string ss = UserInput.GetNewString(doc, ":1表示冻结水系统；2表示冻结风系统");
-            Transaction trans = db.TransactionManager.StartTransaction();
-          
+            using (Transaction trans = db.TransactionManager.StartTransaction())
+            {
                 PromptEntityOptions peo = new PromptEntityOptions("\n请选择一个对象");
                 PromptEntityResult per = doc.Editor.GetEntity(peo);
+                if (per.Status != PromptStatus.OK) return;
                 
                 doc.Editor.WriteMessage("\n" + per.ObjectId.ToString());
                 ObjectId viewport = ObjectId.Null;
@@ -177,7 +178,7 @@ namespace CADtest
                     doc.Editor.UpdateScreen();
                     doc.Editor.Regen();
                 }
-            
+            }
            
         }
         /// <summary>

@@ -87,7 +87,7 @@ namespace CADtest
             using (Transaction acTrans = acCurDb.TransactionManager.StartTransaction())
             {
                 //First we'll check that the textstyle doesn't already exist according to our method   
-                TextStyleTable table = (TextStyleTable)(acTrans.GetObject(acCurDb.TextStyleTableId, OpenMode.ForWrite));
+                TextStyleTable table = (TextStyleTable)(acTrans.GetObject(acCurDb.TextStyleTableId, OpenMode.ForRead));
                 // Existing style is returned unchanged; its fonts, height and scale are not
                 // updated.
                 ObjectId styleId = GetIdFromSymbolTable(table, name);

@@ -20,6 +20,7 @@ namespace CADtest
             // Default comes from the value last stored under the same message, so renaming a
             // prompt loses its remembered value.
             dblOps.DefaultValue = System.Convert.ToDouble(INIOper.GetValue(message));
+            dblOps.UseDefaultValue = true;
             dblOps.AllowNegative = false;
             dblOps.AllowZero = false;
             PromptDoubleResult dblRes = doc.Editor.GetDouble(dblOps);

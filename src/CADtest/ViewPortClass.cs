@@ -16,8 +16,8 @@ namespace CADtest
         {
             Document doc = Application.DocumentManager.MdiActiveDocument;
             Database db = doc.Database;
-            Transaction tr = db.TransactionManager.StartTransaction();
-
+            using (Transaction tr = db.TransactionManager.StartTransaction())
+            {
                 PromptEntityResult res = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个多段线"));
                 Polyline ent = null;
                 // Anything other than a polyline, or a cancelled pick, ends the command without
@@ -90,6 +90,7 @@ namespace CADtest
                 doc.Editor.WriteMessage("\n");
                 tr.Commit();
                 tr.Dispose();
+            }
         }
 
     }

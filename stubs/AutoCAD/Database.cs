@@ -85,7 +85,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId TextStyleTableId => Styles.ObjectId;
         public ObjectId CurrentSpaceId => Blocks[BlockTableRecord.ModelSpace];
         public ObjectId Clayer { get; set; }
-        public TransactionManager TransactionManager => new TransactionManager();
+        public TransactionManager TransactionManager { get; } = new TransactionManager();
         internal BlockTableRecord ModelSpace => (BlockTableRecord)CurrentSpaceId.Object;
         internal BlockTableRecord PaperSpace => (BlockTableRecord)Blocks[BlockTableRecord.PaperSpace].Object;
 
@@ -107,18 +107,30 @@ namespace Autodesk.AutoCAD.DatabaseServices
             handle != null && byHandle.TryGetValue(handle, out DBObject obj) ? obj : null;
     }
 
+    /// <summary>Counts the database's transactions that are started and not yet ended.</summary>
     public class TransactionManager
     {
-        public Transaction StartTransaction() => new Transaction();
+        public int NumberOfActiveTransactions { get; internal set; }
+        public Transaction StartTransaction() => new Transaction(this);
     }
 
-    /// <summary>Hands out the live objects: changes apply at once and nothing is rolled back.</summary>
+    /// <summary>
+    /// Hands out the live objects: changes apply at once and nothing is rolled back. Commit or
+    /// Dispose ends it; an ended transaction opens no more objects.
+    /// </summary>
     public class Transaction : IDisposable
     {
-        public DBObject GetObject(ObjectId id, OpenMode mode) => id.GetObject(mode);
+        private TransactionManager manager;
+        internal Transaction(TransactionManager manager) { this.manager = manager; manager.NumberOfActiveTransactions++; }
+        public DBObject GetObject(ObjectId id, OpenMode mode) =>
+            manager != null ? id.GetObject(mode) : throw new InvalidOperationException("eNoActiveTransactions");
         public void AddNewlyCreatedDBObject(DBObject obj, bool add) { }
-        public void Commit() { }
-        public void Dispose() { }
+        public void Commit() => Dispose();
+        public void Dispose()
+        {
+            if (manager != null) manager.NumberOfActiveTransactions--;
+            manager = null;
+        }
     }
 
     public abstract class SymbolTableRecord : DBObject

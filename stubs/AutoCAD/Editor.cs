@@ -156,7 +156,7 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             while (true)
             {
-                string answer = Ask(options.Message + " <" + options.DefaultValue.ToString(CultureInfo.InvariantCulture) + ">");
+                string answer = Ask(options.Message + (options.UseDefaultValue ? " <" + options.DefaultValue.ToString(CultureInfo.InvariantCulture) + ">" : ""));
                 if (answer == null) return new PromptDoubleResult(PromptStatus.Cancel, 0);
                 if (answer == "")
                     return options.UseDefaultValue ? new PromptDoubleResult(PromptStatus.OK, options.DefaultValue)

@@ -111,6 +111,7 @@ namespace CADtest.Tests
             var note = d.Add(new MText { Contents = "回水" }, "VPIPE-空冷回水");
             var other = d.Add(new DBText { TextString = "家具" }, "建筑-家具");
             d.Run("", c => c.T5());
+            new Drawing().Run("", c => c.T5());
 
             Assert.Equal(new[] { "M-送风-风管", "M-空调-设备标注", "M-空调冷水-管道-回", "建筑-家具" },
                          new Entity[] { duct, label, note, other }.Select(e => e.Layer));
@@ -264,15 +265,11 @@ namespace CADtest.Tests
             Assert.All(new[] { water, air, zones, furniture }, l => Assert.False(l.IsFrozen));
         }
 
-        private static Hatch ThreeLoopHatch()
+        private static readonly (int, int)[] Square = { (0, 0), (1000, 0), (2000, 0), (2000, 1000), (2000, 2000), (1000, 2000), (0, 2000), (0, 1000) };
+
+        private static Hatch HatchOf(params (int, int)[][] loops)
         {
             var hatch = new Hatch();
-            var loops = new[]
-            {
-                new[] { (-500, -500), (2500, -500), (2500, 2500), (-500, 2500) },
-                new[] { (100, 100), (300, 100), (300, 300) },
-                new[] { (0, 0), (1000, 0), (2000, 0), (2000, 1000), (2000, 2000), (1000, 2000), (0, 2000), (0, 1000) }
-            };
             foreach (var pts in loops)
             {
                 var loop = new HatchLoop();
@@ -287,18 +284,50 @@ namespace CADtest.Tests
         }
 
         [Fact]
-        public void TC_TracesTheThirdHatchLoopWithoutItsStraightThroughPoints()
+        public void TC_TracesTheOuterLoopOfEachHatchWithoutItsStraightThroughPoints()
         {
             var d = new Drawing();
-            var hatch = d.Add(ThreeLoopHatch());
+            var hatch = d.Add(HatchOf(Square));
             d.Run(Pick(hatch) + "\n", c => c.TC());
             Assert.Equal(new[] { new Point2d(0, 0), new Point2d(2000, 0), new Point2d(2000, 2000), new Point2d(0, 2000) },
                          Vertices(d.All<Polyline>().Single()));
 
-            var br = d.Add(new BlockReference(new Point3d(10000, 0, 0), d.Block("填充块", ThreeLoopHatch()).ObjectId));
+            var islands = HatchOf(Square, new[] { (100, 100), (300, 100), (300, 300) }, new[] { (500, 500), (1500, 500), (1500, 1500) });
+            var br = d.Add(new BlockReference(new Point3d(10000, 0, 0), d.Block("填充块", islands, HatchOf(Square)).ObjectId));
             d.Run(Pick(br) + "\n", c => c.TC());
-            Assert.Equal(new[] { new Point2d(10000, 0), new Point2d(12000, 0), new Point2d(12000, 2000), new Point2d(10000, 2000) },
-                         Vertices(d.All<Polyline>().Last()));
+            var traced = d.All<Polyline>().Skip(1).ToArray();
+            Assert.Equal(2, traced.Length);
+            Assert.All(traced, pl => Assert.Equal(new[] { new Point2d(10000, 0), new Point2d(12000, 0), new Point2d(12000, 2000), new Point2d(10000, 2000) },
+                                                  Vertices(pl)));
+        }
+
+        [Fact]
+        public void TC_DrawsNothingForANonHatchOrALoopWithoutLineEdges()
+        {
+            var d = new Drawing();
+            var text = d.Add(new DBText());
+            var hatch = d.Add(HatchOf(new (int, int)[0]));
+            d.Run(Pick(text) + "\n", c => c.TC());
+            d.Run(Pick(hatch) + "\n", c => c.TC());
+            Assert.Empty(d.All<Polyline>());
+        }
+
+        [Fact]
+        public void Picks_ACancelledPickEndsTheCommandAndChangesNothing()
+        {
+            var d = new Drawing();
+            var (br, atts) = TitleBlock(d);
+            var title = d.Add(new DBText { TextString = "一层 平面图 1:100" });
+            d.Run("^C\n", c => c.A1());
+            d.Run("^C\n", c => c.Test2());
+            d.Run("^C\n", c => c.Test4());
+            d.Run("^C\n", c => c.TM());
+            d.Run(Pick(title) + "\n^C\n", c => c.TM());
+            d.Run("M-02\n^C\n", c => c.TH());
+            d.Run("1\n^C\n", c => c.vd());
+            d.Run("^C\n", c => c.TC());
+            Assert.Equal(("旧", "M-01"), (Text(atts, "图纸名称"), Text(atts, "图号")));
+            Assert.Equal(2, d.All<Entity>().Length);
         }
     }
 }

@@ -70,6 +70,8 @@ namespace CADtest.Tests
         {
             Open(answers);
             command(new CommandClass());
+            // A command leaves no transaction open, whichever way it ends.
+            Xunit.Assert.Equal(0, Db.TransactionManager.NumberOfActiveTransactions);
             return Output.ToString();
         }
 

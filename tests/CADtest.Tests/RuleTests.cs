@@ -31,6 +31,7 @@ namespace CADtest.Tests
             };
             Assert.Equal(new[] { Outline(5)[0], Outline(5)[2], Outline(5)[4], Outline(5)[5] }, HatchOper.DeleteExcessVertex(Outline(5)));
             Assert.Equal(5, HatchOper.DeleteExcessVertex(Outline(15)).Count);
+            Assert.Empty(HatchOper.DeleteExcessVertex(new List<Point2d> { Outline(5)[0] }));
         }
 
         [Fact]
@@ -42,7 +43,7 @@ namespace CADtest.Tests
             Assert.Equal("4.25", INIOper.GetValue("防烟分区长度"));
 
             Assert.Equal(-1, UserInput.GetNewDouble(d.Open("^C\n"), "防烟分区长度"));
-            Assert.Equal(-1, UserInput.GetNewDouble(d.Open("\n"), "防烟分区长度"));
+            Assert.Equal(4.25, UserInput.GetNewDouble(d.Open("\n"), "防烟分区长度"));
             Assert.Equal("4.25", INIOper.GetValue("防烟分区长度"));
         }
     }
