@@ -87,7 +87,7 @@ namespace CADtest
         /// 测试，选择多段线和块改颜色
         /// </summary>
         [CommandMethod("T3")]                   //注册一个新命令
-        public void Test2()
+        public void Test3()
         {
             Document doc = Application.DocumentManager.MdiActiveDocument;//获取当前活动文档
             Database db = doc.Database;//获取当前文档的数据库
@@ -161,10 +161,10 @@ namespace CADtest
             using (Transaction trans = db.TransactionManager.StartTransaction())
             {
                 //获取用户选择对象
-                PromptEntityResult TitlePelm = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个文字对象"));
-                if (TitlePelm.Status != PromptStatus.OK) return;
+                PromptEntityResult TitleRes = doc.Editor.GetEntity(new PromptEntityOptions("\n请选择一个文字对象"));
+                if (TitleRes.Status != PromptStatus.OK) return;
                 //获取用户选择的对象
-                Entity TitleText = trans.GetObject(TitlePelm.ObjectId, OpenMode.ForWrite) as Entity;
+                Entity TitleText = trans.GetObject(TitleRes.ObjectId, OpenMode.ForWrite) as Entity;
                 string title = null;
                 if (TitleText is DBText)
                 {
@@ -191,12 +191,12 @@ namespace CADtest
                     BlockReference br = ent as BlockReference;
                     foreach (ObjectId att in br.AttributeCollection)
                     {
-                        AttributeReference object2 = att.GetObject(OpenMode.ForWrite) as AttributeReference;
+                        AttributeReference attRef = att.GetObject(OpenMode.ForWrite) as AttributeReference;
                         // Tag match is exact and case-sensitive; every attribute with this tag is
                         // overwritten.
-                        if (object2.Tag == "图纸名称")
+                        if (attRef.Tag == "图纸名称")
                         {
-                            object2.TextString = title;
+                            attRef.TextString = title;
                         }
                     }
                 }
@@ -230,11 +230,11 @@ namespace CADtest
                     BlockReference br = ent as BlockReference;
                     foreach (ObjectId att in br.AttributeCollection)
                     {
-                        AttributeReference object2 = att.GetObject(OpenMode.ForWrite) as AttributeReference;
+                        AttributeReference attRef = att.GetObject(OpenMode.ForWrite) as AttributeReference;
                         // Only attributes tagged exactly "图号" receive the new number.
-                        if (object2.Tag == "图号")
+                        if (attRef.Tag == "图号")
                         {
-                            object2.TextString = newNum;
+                            attRef.TextString = newNum;
                         }
                     }
                 }

@@ -21,9 +21,9 @@ namespace CADtest
             Database db = doc.Database;
             string ss = UserInput.GetNewString(doc, ":1表示冻结；0表示不冻结");//交互窗口输入
             // Any answer other than "0", including empty, means freeze.
-            bool a = true;
+            bool freeze = true;
             if (ss == "0")
-            { a = false; }
+            { freeze = false; }
             Transaction trans = db.TransactionManager.StartTransaction();
             LayerTable lt = trans.GetObject(db.LayerTableId, OpenMode.ForRead) as LayerTable;
 
@@ -39,7 +39,7 @@ namespace CADtest
                     {
                         // The current layer cannot be frozen, so it is skipped with a message.
                         if (layer.ObjectId != db.Clayer)
-                        { layer.IsFrozen = a; }
+                        { layer.IsFrozen = freeze; }
                         else
                         { doc.Editor.WriteMessage("\n" + layer.Name + "是当前图层，无法操作！"); }
                     }
@@ -63,9 +63,9 @@ namespace CADtest
             Document doc = Application.DocumentManager.MdiActiveDocument;
             Database db = doc.Database;
             string ss = UserInput.GetNewString(doc, ":1表示冻结；0表示不冻结");
-            bool a = true;
+            bool freeze = true;
             if (ss == "0")
-            { a = false; }
+            { freeze = false; }
             Transaction trans = db.TransactionManager.StartTransaction();
             LayerTable lt = trans.GetObject(db.LayerTableId, OpenMode.ForRead) as LayerTable;
 
@@ -80,7 +80,7 @@ namespace CADtest
                     if (!layer.Name.Contains("设备"))
                     {
                         if (layer.ObjectId != db.Clayer)
-                        { layer.IsFrozen = a; }
+                        { layer.IsFrozen = freeze; }
                         else
                         { doc.Editor.WriteMessage("\n" + layer.Name + "是当前图层，无法操作！"); }
                     }
@@ -120,7 +120,7 @@ namespace CADtest
                 // end in the failure branch.
                 if (trans.GetObject(per.ObjectId, OpenMode.ForRead) is Polyline)
                 {
-                    viewport = GetViewportByPloyline(db, trans, per, doc);
+                    viewport = GetViewportByPolyline(db, trans, per, doc);
                 }
                 
                 if (ObjectId.Null == viewport)
@@ -185,7 +185,7 @@ namespace CADtest
         /// Finds the paper-space viewport whose clip boundary is the picked polyline; returns Null
         /// if none.
         /// </summary>
-        public static ObjectId GetViewportByPloyline(Database db,Transaction trans, PromptEntityResult entRes,Document doc)
+        public static ObjectId GetViewportByPolyline(Database db,Transaction trans, PromptEntityResult entRes,Document doc)
         {
             BlockTable bt = trans.GetObject(db.BlockTableId, OpenMode.ForRead) as BlockTable;
             // Only the default paper-space block is searched, so viewports on other layouts are

@@ -28,19 +28,19 @@ namespace CADtest
             // because negatives and zero are refused.
             if (clearH == -1)
                 return;
-            double Scale = UserInput.GetNewDouble(doc, "防烟分区面积");
-            if (Scale == -1)
+            double area = UserInput.GetNewDouble(doc, "防烟分区面积");
+            if (area == -1)
                 return;
             double length = UserInput.GetNewDouble(doc, "防烟分区长度");
             if (length == -1)
                 return;
             double minH = NTClac.ClacMinClearHeight(clearH);
-            double sc = NTClac.ClacAreaNaturalSmoke(Scale);
+            double sc = NTClac.ClacAreaNaturalSmoke(area);
 
 
             // Every entered and computed value is concatenated with default double formatting, so
             // decimals appear as typed or as calculated.
-            string text = "该房间自然排烟" + "\n" + "净高(无吊顶):" + clearH + "米" + "\n" + "防烟分区面积:" + Scale + "m2" + "\n" + "防烟分区长度:" + length + "米" + "\n" + "最小清晰高度:" + minH + "米" + "\n"
+            string text = "该房间自然排烟" + "\n" + "净高(无吊顶):" + clearH + "米" + "\n" + "防烟分区面积:" + area + "m2" + "\n" + "防烟分区长度:" + length + "米" + "\n" + "最小清晰高度:" + minH + "米" + "\n"
                         + "该房间可开启外窗有效面积" + "\n" + "大于" + sc + "m2，详建施" + "\n" + "排烟窗应在距地1.5米处" + "\n" + "设手动开启装置";
 
             Transaction tr = db.TransactionManager.StartTransaction();
@@ -53,14 +53,14 @@ namespace CADtest
 
             Point2d p = new Point2d(pt.X, pt.Y);
 
-            Polyline plParm = new Polyline();
+            Polyline plFrame = new Polyline();
             // Frame is 3600 by 5400 centred on the pick point, so the text must sit around that
             // point to stay inside it.
-            plParm.AddVertexAt(0, p.Add(new Vector2d(1800, 2700)), 0, 0, 0);
-            plParm.AddVertexAt(1, p.Add(new Vector2d(-1800, 2700)), 0, 0, 0);
-            plParm.AddVertexAt(2, p.Add(new Vector2d(-1800, -2700)), 0, 0, 0);
-            plParm.AddVertexAt(3, p.Add(new Vector2d(1800, -2700)), 0, 0, 0);
-            plParm.Closed = true;
+            plFrame.AddVertexAt(0, p.Add(new Vector2d(1800, 2700)), 0, 0, 0);
+            plFrame.AddVertexAt(1, p.Add(new Vector2d(-1800, 2700)), 0, 0, 0);
+            plFrame.AddVertexAt(2, p.Add(new Vector2d(-1800, -2700)), 0, 0, 0);
+            plFrame.AddVertexAt(3, p.Add(new Vector2d(1800, -2700)), 0, 0, 0);
+            plFrame.Closed = true;
 
             string LayName = "M-注释-防烟分区注释";
             // The first call is kept for its lookup side effect; the same id is fetched again for
@@ -68,7 +68,7 @@ namespace CADtest
             LayOper.GetLayIdByName(tr, db, LayName);
 
            
-            plParm.SetLayerId(LayOper.GetLayIdByName(tr,db,LayName),false);
+            plFrame.SetLayerId(LayOper.GetLayIdByName(tr,db,LayName),false);
             mtext.SetLayerId(LayOper.GetLayIdByName(tr, db, LayName), false);
             
             // Entities get their layer before being appended so they are never committed on the
@@ -76,8 +76,8 @@ namespace CADtest
             btr.AppendEntity(mtext);
             tr.AddNewlyCreatedDBObject(mtext, true);
 
-            btr.AppendEntity(plParm);
-            tr.AddNewlyCreatedDBObject(plParm, true);
+            btr.AppendEntity(plFrame);
+            tr.AddNewlyCreatedDBObject(plFrame, true);
 
             tr.Commit();
             tr.Dispose();
@@ -100,8 +100,8 @@ namespace CADtest
             if (clearH == -1)
                 return;
 
-            double Scale = UserInput.GetNewDouble(doc, "防烟分区面积");
-            if (Scale == -1)
+            double area = UserInput.GetNewDouble(doc, "防烟分区面积");
+            if (area == -1)
                 return;
 
             double length = UserInput.GetNewDouble(doc, "防烟分区长度");
@@ -121,13 +121,13 @@ namespace CADtest
                 return;
 
             double minH = NTClac.ClacMinClearHeight(clearH);
-            double V = NTClac.ClacSmokeVolume(Scale);
+            double V = NTClac.ClacSmokeVolume(area);
             // Zone volume depends only on area; the outlet limit depends only on Q, Z and db.
             double maxV = NTClac.ClacMaxSmokeVolume(Q, Z, smokeDb);
            
                
 
-            string text = "防烟分区(机械排烟)" + "\n" + "防烟分区面积：" + Scale + "m2" + "\n" + "排烟量:"+V+"m3/h"
+            string text = "防烟分区(机械排烟)" + "\n" + "防烟分区面积：" + area + "m2" + "\n" + "排烟量:"+V+"m3/h"
                           + "\n" + "防烟分区长度:" + length + "m" + "\n" + "净高（无吊顶）:" + clearH + "m" + "\n" + "最小清晰高度:" + minH + "m"+ "\n" 
                           + "排烟口最大排烟量:" + maxV + "m3/h" + "\n"
                 + "排烟口中心安装高度:≥" + (Z + smokeDb) + "m" + "\n" + "排烟口下烟层厚度:" + smokeDb + "m";
@@ -141,13 +141,13 @@ namespace CADtest
 
             Point2d p = new Point2d(pt.X, pt.Y);
 
-            Polyline plParm = new Polyline();
+            Polyline plFrame = new Polyline();
             // Wider 4500 by 5400 frame to fit the 5000 text width and the extra lines.
-            plParm.AddVertexAt(0, p.Add(new Vector2d(2250, 2700)), 0, 0, 0);
-            plParm.AddVertexAt(1, p.Add(new Vector2d(-2250, 2700)), 0, 0, 0);
-            plParm.AddVertexAt(2, p.Add(new Vector2d(-2250, -2700)), 0, 0, 0);
-            plParm.AddVertexAt(3, p.Add(new Vector2d(2250, -2700)), 0, 0, 0);
-            plParm.Closed = true;
+            plFrame.AddVertexAt(0, p.Add(new Vector2d(2250, 2700)), 0, 0, 0);
+            plFrame.AddVertexAt(1, p.Add(new Vector2d(-2250, 2700)), 0, 0, 0);
+            plFrame.AddVertexAt(2, p.Add(new Vector2d(-2250, -2700)), 0, 0, 0);
+            plFrame.AddVertexAt(3, p.Add(new Vector2d(2250, -2700)), 0, 0, 0);
+            plFrame.Closed = true;
 
             // Q and Z are placed below the frame bottom edge (-2700) at -2900 on a separate
             // calculation-parameter layer.
@@ -157,7 +157,7 @@ namespace CADtest
             LayOper.GetLayIdByName(tr, db, LayName);
 
 
-            plParm.SetLayerId(LayOper.GetLayIdByName(tr, db, LayName), false);
+            plFrame.SetLayerId(LayOper.GetLayIdByName(tr, db, LayName), false);
             mtext.SetLayerId(LayOper.GetLayIdByName(tr, db, LayName), false);
             string LayName2 = "M-辅助-计算参数块";
             LayOper.GetLayIdByName(tr, db, LayName2);
@@ -167,8 +167,8 @@ namespace CADtest
             tr.AddNewlyCreatedDBObject(mtext, true);
             btr.AppendEntity(eQZ);
             tr.AddNewlyCreatedDBObject(eQZ, true);
-            btr.AppendEntity(plParm);
-            tr.AddNewlyCreatedDBObject(plParm, true);
+            btr.AppendEntity(plFrame);
+            tr.AddNewlyCreatedDBObject(plFrame, true);
 
             tr.Commit();
             tr.Dispose();

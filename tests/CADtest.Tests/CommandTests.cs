@@ -128,7 +128,7 @@ namespace CADtest.Tests
             LayerTableRecord furniture = d.Layer("建筑-家具", 1), duct = d.Layer("M-送风-风管", 4), beam = d.Layer("结构-梁", 5);
             var pl = d.Add(Rectangle(0, 0, 10, 10), "建筑-家具");
             pl.ColorIndex = 1;
-            d.Run(Pick(pl) + "\n", c => c.Test2());
+            d.Run(Pick(pl) + "\n", c => c.Test3());
             Assert.Equal(256, pl.ColorIndex);
             Assert.Contains("\n建筑-家具\n*Model_Space", d.Output.ToString());
 
@@ -139,7 +139,7 @@ namespace CADtest.Tests
             var grille = On(new Circle(Point3d.Origin, Vector3d.ZAxis, 1) { ColorIndex = 1 }, duct);
             var outer = d.Block("outer", outline, grille, new BlockReference(Point3d.Origin, inner.ObjectId));
             var br = d.Add(new BlockReference(Point3d.Origin, outer.ObjectId) { ColorIndex = 5 });
-            d.Run(Pick(br) + "\n", c => c.Test2());
+            d.Run(Pick(br) + "\n", c => c.Test3());
 
             Assert.All(new Entity[] { br, outline, grille, nested }, e => Assert.Equal(256, e.ColorIndex));
             Assert.Equal(new short[] { 8, 4, 8 }, new[] { furniture, duct, beam }.Select(l => l.Color.ColorIndex));
@@ -319,7 +319,7 @@ namespace CADtest.Tests
             var (br, atts) = TitleBlock(d);
             var title = d.Add(new DBText { TextString = "一层 平面图 1:100" });
             d.Run("^C\n", c => c.A1());
-            d.Run("^C\n", c => c.Test2());
+            d.Run("^C\n", c => c.Test3());
             d.Run("^C\n", c => c.Test4());
             d.Run("^C\n", c => c.TM());
             d.Run(Pick(title) + "\n^C\n", c => c.TM());
