@@ -40,9 +40,6 @@ namespace CADtest
                         "负荷:"+Math.Round(area*heatload/1000,2)+"kW\n"+
                         "冷负荷指标:"+Math.Round(heatload,2)+"W/m2",pt,4000);
                     doc.Editor.WriteMessage(area.ToString());
-                    LayOper.GetLayIdByName(trans, db, "M-注释-计算");
-                    // GetLayIdByName is called twice; only this second result is applied to the
-                    // text, with notification off.
                     mtext.SetLayerId(LayOper.GetLayIdByName(trans, db, "M-注释-计算"), false);
 
                     btr.AppendEntity(mtext);

@@ -64,7 +64,7 @@ namespace CADtest
                     foreach (ObjectId id in btref)
                     {
                     
-                        Entity en = (trans.GetObject(id, OpenMode.ForWrite) as Entity);
+                        Entity en = trans.GetObject(id, OpenMode.ForWrite) as Entity;
                         if (en is Hatch)
                         {
                             Hatch hatch = en as Hatch;

@@ -72,9 +72,7 @@ namespace CADtest
                 // untouched.
                 if (ent.Layer == oldLayer)//图层遍历
                 {
-                    doc.Editor.WriteMessage("\n" + ent.Layer.ToString());
-                    // Result discarded; the same lookup is repeated on the next line.
-                    LayOper.GetLayIdByName(trans, db, newLayer);
+                    doc.Editor.WriteMessage("\n" + ent.Layer);
                     // If newLayer does not exist the lookup returns ObjectId.Null and that is
                     // passed to SetLayerId.
                     ent.SetLayerId(LayOper.GetLayIdByName(trans, db, newLayer), false);

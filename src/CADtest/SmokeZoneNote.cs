@@ -63,9 +63,6 @@ namespace CADtest
             plFrame.Closed = true;
 
             string LayName = "M-注释-防烟分区注释";
-            // The first call is kept for its lookup side effect; the same id is fetched again for
-            // each entity.
-            LayOper.GetLayIdByName(tr, db, LayName);
 
            
             plFrame.SetLayerId(LayOper.GetLayIdByName(tr,db,LayName),false);
@@ -154,13 +151,11 @@ namespace CADtest
             DBText eQZ = TextOper.CreateNewDBtext(tr,db,"Q="+Q+"，Z="+Z,pt.Add(new Vector3d(-2000,-2900,0)));
 
             string LayName = "M-注释-防烟分区注释";
-            LayOper.GetLayIdByName(tr, db, LayName);
 
 
             plFrame.SetLayerId(LayOper.GetLayIdByName(tr, db, LayName), false);
             mtext.SetLayerId(LayOper.GetLayIdByName(tr, db, LayName), false);
             string LayName2 = "M-辅助-计算参数块";
-            LayOper.GetLayIdByName(tr, db, LayName2);
             eQZ.SetLayerId(LayOper.GetLayIdByName(tr, db, LayName2), false);
 
             btr.AppendEntity(mtext);

@@ -131,7 +131,7 @@ namespace CADtest
                 if (st.Has(key))
                 {
                     // We'll start with the simple, non-looping way:   
-                    ObjectId id = (ObjectId)st[key];
+                    ObjectId id = st[key];
                     //However this might fail if the object has been erased and we've not been given an UnknownDbObject   
                     //If we have the "correct" one, we'll return it   
                     if (!id.IsErased) return id;
