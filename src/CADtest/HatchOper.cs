@@ -134,9 +134,9 @@ namespace CADtest
                     b = inputList[i + 1] - inputList[i];
                     a = inputList[i] - inputList[i - 1];
                 }
-                // A point is kept only when the direction turns by more than 0.1745 rad (10
+                // A point is kept only when the direction turns by more than π/18 rad (10
                 // degrees) there; a 5-degree bend is removed as nearly straight.
-                if (b.GetAngleTo(a) > 0.17453292519943295)
+                if (b.GetAngleTo(a) > System.Math.PI / 18)
                 {
                     outputList.Add(inputList[i]);
                 }
